@@ -1,5 +1,4 @@
 Imports Microsoft.Win32
-Imports Starter2010.My
 Imports Microsoft.VisualBasic
 Imports System.Runtime.InteropServices
 
@@ -37,6 +36,11 @@ Public Class Form1
         ' ".mde" is appended at launch, so the database must share the exe's name and folder.
         exeName = Application.ExecutablePath.Substring(0, Application.ExecutablePath.Length - 4)
         exeName = exeName.Trim
+        If Not My.Computer.FileSystem.FileExists(exeName & ".mde") Then
+            DisplayErrorMessageMdeFileMissing(exeName)
+            Application.Exit()
+            Exit Sub
+        End If
 
         AccessVersion = ""
         MSAccessSecRegister = ""
@@ -86,7 +90,7 @@ Public Class Form1
         ts = CreateKeyForAccess()
 
         ' Launch database program with corresponding mde file and wait for completion
-        Dim p As Process = Diagnostics.Process.Start(Chr(34) & AccessVersion & "MSAccess.exe" & Chr(34), Chr(34) & exeName & ".mde" & Chr(34))
+        Dim p As Process = Diagnostics.Process.Start(AccessVersion & "MSAccess.exe", Chr(34) & exeName & ".mde" & Chr(34))
         ' Blocks until Access closes, so the trusted-location key stays in place for the whole
         ' session.
         p.WaitForExit()
@@ -380,7 +384,7 @@ Public Class Form1
             rgkVersionsList2 = Registry.CurrentUser.OpenSubKey(sk2 & "\" & nms(i), False)
             ' RegistryKey.ToString gives the full name including the hive, so only the key created
             ' by this run matches. Other trusted locations are left untouched.
-            If rgkVersionsList2.ToString = sk1 & "\" & sk2 & "\LocationFluke" & ts Then
+            If LCase(rgkVersionsList2.ToString) = LCase(sk1 & "\" & sk2 & "\LocationFluke" & ts) Then
                 Registry.CurrentUser.DeleteSubKey(sk2 & "\LocationFluke" & ts)
             End If
         Next
