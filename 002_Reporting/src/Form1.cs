@@ -793,7 +793,7 @@ namespace Reporting
 				{
 					// Same shift for the part after an omitted one. For DPN1 without part 5,
 					// "Summary continued" sits at index 5 and maps to _6.ll.
-					if ((this.mdeReportTyp == "DPN1" || this.mdeReportTyp == "IETPIR" || this.mdeReportTyp == "IETPIR2012") && this.pagesInPart[5] == 0)
+					if (this.mdeReportTyp == "DPN1" && this.pagesInPart[5] == 0)
 					{
 						s = mdeLLPath + mdeReportVorlage + "_6.ll";
 					} 

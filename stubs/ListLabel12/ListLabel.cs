@@ -191,6 +191,7 @@ namespace combit.ListLabel12
 				designer.Size = new Size(640, 480);
 				designer.Controls.Add(editor);
 				designer.Controls.Add(ok);
+				designer.Shown += delegate { editor.Select(0, 0); };
 				if (designer.ShowDialog() == DialogResult.OK)
 					File.WriteAllText(template, editor.Text.Replace("\r\n", "\n"));
 			}

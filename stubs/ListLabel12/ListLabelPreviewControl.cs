@@ -121,7 +121,7 @@ namespace combit.ListLabel12
 			e.Graphics.FillRectangle(Brushes.White, 0, 0, 2100, 2970);
 			if (ListLabel != null)
 				ListLabel.OnDrawPage(new DrawPageEventArgs(e.Graphics, true));
-			using (Font font = new Font(FontFamily.GenericMonospace, 40))
+			using (Font font = new Font(FontFamily.GenericMonospace, 55))
 			{
 				string[] lines = pages[currentPage].Split('\n');
 				for (int i = 0; i < lines.Length; i++)
