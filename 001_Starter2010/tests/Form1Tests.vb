@@ -4,6 +4,7 @@
 ''' answered with xdotool on the X display.
 ''' </summary>
 Public Class Form1Tests
+    Implements IDisposable
     Private ReadOnly root As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
     Private ReadOnly app As String = Path.Combine(root, "app")
     Private ReadOnly bin As String = AppDomain.CurrentDomain.BaseDirectory
@@ -14,6 +15,10 @@ Public Class Form1Tests
         File.Copy(Path.Combine(bin, "Starter2010.exe"), Path.Combine(app, "Starter2010.exe"))
     End Sub
 
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(root, True)
+    End Sub
+
     Private Function Mono(exe As String, args As String, Optional answer As String = Nothing, Optional title As String = ".") As String
         Dim info As New ProcessStartInfo("mono", """" & exe & """ " & args)
         info.UseShellExecute = False
@@ -22,7 +27,8 @@ Public Class Form1Tests
         info.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(root, "machine")
         Dim p As Process = Process.Start(info)
         Dim output = p.StandardOutput.ReadToEndAsync()
-        Do Until p.WaitForExit(500) OrElse answer Is Nothing
+        Dim giveUp = Date.Now.AddSeconds(60)
+        Do Until p.WaitForExit(500) OrElse answer Is Nothing OrElse Date.Now > giveUp
             If Xdotool("search --name """ & title & """") Then
                 asked = True
                 Xdotool("key " & answer)
