@@ -90,12 +90,14 @@ Public Class Form1
         ts = CreateKeyForAccess()
 
         ' Launch database program with corresponding mde file and wait for completion
-        Dim p As Process = Diagnostics.Process.Start(AccessVersion & "MSAccess.exe", Chr(34) & exeName & ".mde" & Chr(34))
-        ' Blocks until Access closes, so the trusted-location key stays in place for the whole
-        ' session.
-        p.WaitForExit()
-
-        DeleteKeyForAccess()
+        Try
+            Dim p As Process = Diagnostics.Process.Start(AccessVersion & "MSAccess.exe", Chr(34) & exeName & ".mde" & Chr(34))
+            ' Blocks until Access closes, so the trusted-location key stays in place for the whole
+            ' session.
+            p.WaitForExit()
+        Finally
+            DeleteKeyForAccess()
+        End Try
 
         Application.Exit()
         Exit Sub
@@ -359,7 +361,7 @@ Public Class Form1
 
         ' sk2 is relative to HKEY_CURRENT_USER, but Registry.SetValue needs a name that starts
         ' with the hive, which is why sk1 is prefixed there.
-        Registry.CurrentUser.CreateSubKey(sk2 & "\LocationFluke" & sKey)
+        Registry.CurrentUser.CreateSubKey(sk2 & "\LocationFluke" & sKey).Close()
         ' Access trusts the folder given in Path, which is the launcher's folder that holds the
         ' .mde.
         Registry.SetValue(sk1 & "\" & sk2 & "\LocationFluke" & sKey, "Path", startupPath)
@@ -387,7 +389,9 @@ Public Class Form1
             If LCase(rgkVersionsList2.ToString) = LCase(sk1 & "\" & sk2 & "\LocationFluke" & ts) Then
                 Registry.CurrentUser.DeleteSubKey(sk2 & "\LocationFluke" & ts)
             End If
+            rgkVersionsList2.Close()
         Next
+        obj.Close()
     End Sub
 
     Private Function GetBitness() As String

@@ -283,44 +283,50 @@ namespace Reporting
 			// create object dataadapter needed to fill dataset
 			OleDbConnection myConnection = new OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" + mdeDatabasePath);
 			myConnection.Open();
-			string selectString;
-			String databaseTable = "CertNic";
-			selectString = "SELECT * FROM [0100U_CertNic] WHERE PID = ?";
-			dataAdapterFill(ds, myConnection, selectString, databaseTable, pid);
+			try
+			{
+				string selectString;
+				String databaseTable = "CertNic";
+				selectString = "SELECT * FROM [0100U_CertNic] WHERE PID = ?";
+				dataAdapterFill(ds, myConnection, selectString, databaseTable, pid);
 
-			// Rows[0] requires at least one CertNic row for the PID, and only that row is split. A
-			// and tab and b gives two entries, and an empty string gives one empty entry. DBNull
-			// leaves the array as it was, which is null on the first run.
-			if (ds.Tables["CertNic"].Rows[0]["A6"] != System.DBNull.Value) {
-				this.CertNicA6 = ((String) ds.Tables["CertNic"].Rows[0]["A6"]).Split('\t');
-			};
-			if (ds.Tables["CertNic"].Rows[0]["A7"] != System.DBNull.Value) {
-				this.CertNicA7 = ((String) ds.Tables["CertNic"].Rows[0]["A7"]).Split('\t');
-			};
+				// Rows[0] requires at least one CertNic row for the PID, and only that row is split. A
+				// and tab and b gives two entries, and an empty string gives one empty entry. DBNull
+				// leaves the array as it was, which is null on the first run.
+				if (ds.Tables["CertNic"].Rows[0]["A6"] != System.DBNull.Value) {
+					this.CertNicA6 = ((String) ds.Tables["CertNic"].Rows[0]["A6"]).Split('\t');
+				};
+				if (ds.Tables["CertNic"].Rows[0]["A7"] != System.DBNull.Value) {
+					this.CertNicA7 = ((String) ds.Tables["CertNic"].Rows[0]["A7"]).Split('\t');
+				};
 
-			databaseTable = "Observation";
-			selectString = "SELECT * FROM [0100U_Observation] WHERE PID = ? ORDER BY row";
-			dataAdapterFill(ds, myConnection, selectString, databaseTable, pid);
+				databaseTable = "Observation";
+				selectString = "SELECT * FROM [0100U_Observation] WHERE PID = ? ORDER BY row";
+				dataAdapterFill(ds, myConnection, selectString, databaseTable, pid);
 
-			databaseTable = "Verteiler";
-			// Gives one row per Verteiler of the inspection. The listed CertNic columns are
-			// repeated on each row.
-			selectString = "SELECT [0100U_CertNic].CodeTW,M1,M2,M3,M4,M5,M6,M7,M8,M9,M10,M11,M12,M13,M14,M15,M16,M17,M18,M19,M20,M21,M22,M23,M24,M25,M26,M27,M28,L1,L2,L3,L4,L5,L6,L7,L8,L9,L10,[0100U_CertNic].CertNumber,[0100_Verteiler].* FROM [0100U_CertNic] INNER JOIN [0100_Verteiler] ON [0100U_CertNic].PID = [0100_Verteiler].PrüfungID WHERE ((([0100U_CertNic].PID)=?));";
-			dataAdapterFill(ds, myConnection, selectString, databaseTable, pid);
+				databaseTable = "Verteiler";
+				// Gives one row per Verteiler of the inspection. The listed CertNic columns are
+				// repeated on each row.
+				selectString = "SELECT [0100U_CertNic].CodeTW,M1,M2,M3,M4,M5,M6,M7,M8,M9,M10,M11,M12,M13,M14,M15,M16,M17,M18,M19,M20,M21,M22,M23,M24,M25,M26,M27,M28,L1,L2,L3,L4,L5,L6,L7,L8,L9,L10,[0100U_CertNic].CertNumber,[0100_Verteiler].* FROM [0100U_CertNic] INNER JOIN [0100_Verteiler] ON [0100U_CertNic].PID = [0100_Verteiler].PrüfungID WHERE ((([0100U_CertNic].PID)=?));";
+				dataAdapterFill(ds, myConnection, selectString, databaseTable, pid);
 
-			databaseTable = "Stromkreis";
-			// The inner joins keep only Stromkreis rows that have a Messung row, one row per pair.
-			selectString = "SELECT [0100_Stromkreis].*, [0100_Messung].* FROM [0100_Verteiler] INNER JOIN ([0100_Stromkreis] INNER JOIN [0100_Messung] ON [0100_Stromkreis].StromkreisID = [0100_Messung].StromkreisID) ON [0100_Verteiler].VerteilerID = [0100_Stromkreis].VerteilerID WHERE ((([0100_Verteiler].PrüfungID)=?));";
-			dataAdapterFill(ds, myConnection, selectString, databaseTable, pid);
+				databaseTable = "Stromkreis";
+				// The inner joins keep only Stromkreis rows that have a Messung row, one row per pair.
+				selectString = "SELECT [0100_Stromkreis].*, [0100_Messung].* FROM [0100_Verteiler] INNER JOIN ([0100_Stromkreis] INNER JOIN [0100_Messung] ON [0100_Stromkreis].StromkreisID = [0100_Messung].StromkreisID) ON [0100_Verteiler].VerteilerID = [0100_Stromkreis].VerteilerID WHERE ((([0100_Verteiler].PrüfungID)=?));";
+				dataAdapterFill(ds, myConnection, selectString, databaseTable, pid);
 
-			//Define the relationship of the two tables:
-			ds.Relations.Add(new DataRelation("CertNic2Verteiler", ds.Tables["CertNic"].Columns["PID"], ds.Tables["Verteiler"].Columns["PrüfungID"]));
-			// The relations are added only after all four tables are filled, because each needs
-			// both of its tables. With the default constraints, parent values must be unique and
-			// every child value must have a parent, or Add throws.
-			ds.Relations.Add(new DataRelation("Verteiler2Stromkreis", ds.Tables["Verteiler"].Columns["VerteilerID"], ds.Tables["Stromkreis"].Columns["VerteilerID"]));
-			ds.Relations.Add(new DataRelation("CertNic2Observation", ds.Tables["CertNic"].Columns["PID"], ds.Tables["Observation"].Columns["PID"]));
-			myConnection.Close();
+				//Define the relationship of the two tables:
+				ds.Relations.Add(new DataRelation("CertNic2Verteiler", ds.Tables["CertNic"].Columns["PID"], ds.Tables["Verteiler"].Columns["PrüfungID"]));
+				// The relations are added only after all four tables are filled, because each needs
+				// both of its tables. With the default constraints, parent values must be unique and
+				// every child value must have a parent, or Add throws.
+				ds.Relations.Add(new DataRelation("Verteiler2Stromkreis", ds.Tables["Verteiler"].Columns["VerteilerID"], ds.Tables["Stromkreis"].Columns["VerteilerID"]));
+				ds.Relations.Add(new DataRelation("CertNic2Observation", ds.Tables["CertNic"].Columns["PID"], ds.Tables["Observation"].Columns["PID"]));
+			}
+			finally
+			{
+				myConnection.Close();
+			}
 		}
 
 		public void setParameters(String sP)
@@ -470,7 +476,7 @@ namespace Reporting
 					this.listLabelPreviewControl1.Language = combit.ListLabel12.LlLanguage.German;
 					break;
 				default:	// also English
-					LL.Language = combit.ListLabel12.LlLanguage.German;
+					LL.Language = combit.ListLabel12.LlLanguage.English;
 					this.listLabelPreviewControl1.Language = combit.ListLabel12.LlLanguage.English;
 					break;
 			}
@@ -703,7 +709,11 @@ namespace Reporting
 			if (e.IsBeforePaint)
 			{
 				if (this.mdeMode == "Demo" || this.mdeMode == "DemoDesign") {
-					e.Graphics.DrawString("DEMO-VERSION!", new System.Drawing.Font("Arial", 100, System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(System.Drawing.Color.LightGray), 500, 800);
+					using (System.Drawing.Font demoFont = new System.Drawing.Font("Arial", 100, System.Drawing.FontStyle.Regular))
+					using (System.Drawing.SolidBrush demoBrush = new System.Drawing.SolidBrush(System.Drawing.Color.LightGray))
+					{
+						e.Graphics.DrawString("DEMO-VERSION!", demoFont, demoBrush, 500, 800);
+					}
 				}
 			}
 		}
