@@ -8,12 +8,13 @@ Imports System.Runtime.InteropServices
 ''' </summary>
 Public Class Form1
     ''' <summary>
-    ''' sk1, sk2 and ts are set in Form1_Load before CreateKeyForAccess and DeleteKeyForAccess read
-    ''' them. The delete only finds this run's key while they keep those values.
+    ''' rootKeyName, trustedLocationsKeyName and locationKeySuffix are set in Form1_Load before
+    ''' CreateKeyForAccess and DeleteKeyForAccess read them. The delete only finds this run's key
+    ''' while they keep those values.
     ''' </summary>
-    Dim sk1 As String
-    Dim sk2 As String
-    Dim ts As String
+    Dim rootKeyName As String
+    Dim trustedLocationsKeyName As String
+    Dim locationKeySuffix As String
 
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim OSVersion As String = ""
@@ -82,12 +83,12 @@ Public Class Form1
         End If
 
         ' Access version lower than 2013 or access version higher than 2010 has been detected: use it
-        sk1 = "HKEY_CURRENT_USER"
-        sk2 = MSAccessSecRegister
+        rootKeyName = "HKEY_CURRENT_USER"
+        trustedLocationsKeyName = MSAccessSecRegister
 
         ' Must run before Access starts so the folder is already trusted when the database opens.
-        ' The returned suffix is kept in ts so the same key can be deleted later.
-        ts = CreateKeyForAccess()
+        ' The returned suffix is kept in locationKeySuffix so the same key can be deleted later.
+        locationKeySuffix = CreateKeyForAccess()
 
         ' Launch database program with corresponding mde file and wait for completion
         Try
@@ -154,7 +155,7 @@ Public Class Form1
 
     Private Function IsVersionInstalled(ByVal OSVersion As String, ByVal bitness As String, ByRef n As String, ByRef pathVersion As String, ByRef MSAccessSecRegister As String) As Boolean
         Dim bReturn As Boolean
-        Dim hyperLink As String
+        Dim officeKeyName As String
         Dim RegKey As String
 
         bReturn = False
@@ -165,16 +166,16 @@ Public Class Form1
         ' 64-bit process reads Wow6432Node directly, so both branches look for 32-bit Office.
         If bitness = "32" Then
 
-            hyperLink = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Office\"
+            officeKeyName = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Office\"
             ' Registry.GetValue returns Nothing when the key is missing and "" when only the value
             ' is missing. VB treats Nothing as equal to "", so both cases give False below.
-            pathVersion = Registry.GetValue(hyperLink & n & ".0\Access\InstallRoot", "Path", "")
+            pathVersion = Registry.GetValue(officeKeyName & n & ".0\Access\InstallRoot", "Path", "")
             ' Read registry content to provide access to Sécurity Trust Center to indentified the application as Trusted location
             MSAccessSecRegister = ("SOFTWARE\Microsoft\Office\" & n & ".0\Access\Security\Trusted Locations")
         Else
             ' Read registry content to provide access to Sécurity Trust Center to indentified database as Trusted location
-            hyperLink = "HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\Microsoft\Office\"
-            pathVersion = Registry.GetValue(hyperLink & n & ".0\Access\InstallRoot", "Path", "")
+            officeKeyName = "HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\Microsoft\Office\"
+            pathVersion = Registry.GetValue(officeKeyName & n & ".0\Access\InstallRoot", "Path", "")
             MSAccessSecRegister = ("SOFTWARE\Microsoft\Office\" & n & ".0\Access\Security\Trusted Locations")
         End If
         If pathVersion <> "" Then
@@ -190,7 +191,7 @@ Public Class Form1
     ''' </summary>
     Private Function IsAccess2010_64bitInstalled(ByVal OSVersion As String, ByVal bitness As String) As Boolean
         Dim bReturn As Boolean
-        Dim hyperLink As String
+        Dim officeKeyName As String
         Dim pathVersion As String
         Dim n As String
 
@@ -198,8 +199,8 @@ Public Class Form1
         If bitness = "64" Then
             n = "14"
 
-            hyperLink = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Office\"
-            pathVersion = Registry.GetValue(hyperLink & n & ".0\Access\InstallRoot", "Path", "")
+            officeKeyName = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Office\"
+            pathVersion = Registry.GetValue(officeKeyName & n & ".0\Access\InstallRoot", "Path", "")
         End If
 
         If pathVersion <> "" Then
@@ -216,13 +217,11 @@ Public Class Form1
     ''' text is shown in English, German, French and Dutch.
     ''' </summary>
     Private Function DisplayMessageAccessHighVersion(ByVal installed64 As Boolean) As MsgBoxResult
-        Dim resultDisplayMessageAccessHighVersion As MsgBoxResult
         Dim result As MsgBoxResult
-        Dim titleEenglish, titleGermany, titleFrance, titleHolland As String
-        Dim messageEenglish, messageHolland, messageFrance, messageGermany As String
-        Dim fullEenglish, fullGermany, fullFrance, fullHolland As String
-        Dim youWantEenglish, youWantGermany, youWantFrance, youWantHolland As String
-        Dim strYouWant As String
+        Dim titleEnglish, titleGermany, titleFrance, titleHolland As String
+        Dim messageEnglish, messageHolland, messageFrance, messageGermany As String
+        Dim fullEnglish, fullGermany, fullFrance, fullHolland As String
+        Dim youWantEnglish, youWantGermany, youWantFrance, youWantHolland As String
         Dim installedVersion As String
 
         ' A 64-bit Access 14 leads to a recommendation of the 2002 runtime. Otherwise the 2010
@@ -233,10 +232,10 @@ Public Class Form1
             installedVersion = "2010"
         End If
 
-        titleEenglish = "Access Version Higher than 2010 is installed on this computer."
-        messageEenglish = "Because of some limitations of Access 2013 and Access 2015 it is recommended to exit, install Access " & installedVersion & " Run Time 32bit and then start application again"
-        fullEenglish = titleEenglish & " " & messageEenglish
-        youWantEenglish = "Do you want to exit now ?"
+        titleEnglish = "Access Version Higher than 2010 is installed on this computer."
+        messageEnglish = "Because of some limitations of Access 2013 and Access 2015 it is recommended to exit, install Access " & installedVersion & " Run Time 32bit and then start application again"
+        fullEnglish = titleEnglish & " " & messageEnglish
+        youWantEnglish = "Do you want to exit now ?"
         titleGermany = "Auf diesem Computer ist eine höhere Version als Access 2010 installiert."
         messageGermany = "Aufgrund einiger Einschränkungen von Access 2013 und Access 2015 sollten Sie die Anwendung beenden, Access " & installedVersion & "-Runtime 32bit installieren und anschließend die Anwendung erneut starten."
         fullGermany = titleGermany & " " & messageGermany
@@ -249,15 +248,13 @@ Public Class Form1
         messageHolland = "Vanwege enkele beperkingen van Access 2013 en Access 2015 wordt het aanbevolen af te sluiten, Access " & installedVersion & " RunTime  32bit te installeren en vervolgens de toepassing opnieuw te starten."
         fullHolland = titleHolland & " " & messageHolland
         youWantHolland = "Wilt u nu afsluiten?"
-        strYouWant = youWantEenglish & " / " & youWantGermany & " / " & youWantFrance & " / " & youWantHolland
 
-        result = MsgBox(fullEenglish & vbNewLine & youWantEenglish & vbNewLine & vbNewLine & _
+        result = MsgBox(fullEnglish & vbNewLine & youWantEnglish & vbNewLine & vbNewLine & _
                         fullGermany & vbNewLine & youWantGermany & vbNewLine & vbNewLine & _
                         fullFrance & vbNewLine & youWantFrance & vbNewLine & vbNewLine & _
                         fullHolland & vbNewLine & youWantHolland & vbNewLine & vbNewLine, MsgBoxStyle.YesNo, "")
 
-        resultDisplayMessageAccessHighVersion = result
-        DisplayMessageAccessHighVersion = resultDisplayMessageAccessHighVersion
+        DisplayMessageAccessHighVersion = result
 
     End Function
 
@@ -269,9 +266,9 @@ Public Class Form1
         splitFileName = Split(exeName, "\")
         filename = splitFileName(splitFileName.Length - 1)
 
-        Dim titleEenglish, titleGermany, titleFrance, titleHolland As String
-        Dim messageEenglish, messageHolland, messageFrance, messageGermany As String
-        Dim fullEenglish, fullGermany, fullFrance, fullHolland As Object
+        Dim titleEnglish, titleGermany, titleFrance, titleHolland As String
+        Dim messageEnglish, messageHolland, messageFrance, messageGermany As String
+        Dim fullEnglish, fullGermany, fullFrance, fullHolland As Object
         Dim installedVersion As String
 
         ' Windows "5.1" with a 64-bit process, or a 64-bit Access 14, leads to a recommendation of
@@ -285,9 +282,9 @@ Public Class Form1
                 installedVersion = "2010"
             End If
         End If
-        titleEenglish = "Access (Runtime) 32-bit is required for the function of " & filename & ". Access (Runtime) 32-bit is not installed on this PC."
-        messageEenglish = "Please insert your " & filename & " installation CD, install Access " & installedVersion & " Runtime 32-bit and then start " & filename & " again."
-        fullEenglish = titleEenglish & " " & messageEenglish
+        titleEnglish = "Access (Runtime) 32-bit is required for the function of " & filename & ". Access (Runtime) 32-bit is not installed on this PC."
+        messageEnglish = "Please insert your " & filename & " installation CD, install Access " & installedVersion & " Runtime 32-bit and then start " & filename & " again."
+        fullEnglish = titleEnglish & " " & messageEnglish
         titleGermany = "Access (Runtime)  32-bit ist für die Funktion " & filename & " erforderlich"
         messageGermany = "Access (Runtime) ist auf diesem PC nicht installiert. Bitte legen Sie Ihre Installations-CD für " & filename & " ein, installieren Sie Access " & installedVersion & "-Runtime 32-bit und starten Sie anschließend " & filename & " erneut."
         fullGermany = titleGermany & " " & messageGermany
@@ -298,7 +295,7 @@ Public Class Form1
         messageHolland = "Plaats de installatie-cd van " & filename & " in de speler, installeer Access " & installedVersion & " Runtime 32-bit en start " & filename & " vervolgens opnieuw."
         fullHolland = titleHolland & " " & messageHolland
 
-        MsgBox(fullEenglish & vbNewLine & vbNewLine & fullGermany & vbNewLine & vbNewLine & _
+        MsgBox(fullEnglish & vbNewLine & vbNewLine & fullGermany & vbNewLine & vbNewLine & _
                fullFrance & vbNewLine & vbNewLine & fullHolland, MsgBoxStyle.Critical, _
                "Access (Runtime) not installed / Access (Runtime) ist nicht installiert / Access (Runtime) n'est pas installé / Access (Runtime) is niet geinstalleerd.")
 
@@ -311,12 +308,12 @@ Public Class Form1
         splitFileName = Split(exeName, "\")
         filename = splitFileName(splitFileName.Length - 1)
 
-        Dim titleEenglish, titleGermany, titleFrance, titleHolland As String
-        Dim messageEenglish, messageHolland, messageFrance, messageGermany As String
-        Dim fullEenglish, fullGermany, fullFrance, fullHolland As Object
-        titleEenglish = "File " & exeName & ".mde is missing."
-        messageEenglish = "Please insert " & filename & " installation CD and reinstall."
-        fullEenglish = titleEenglish & vbNewLine & messageEenglish
+        Dim titleEnglish, titleGermany, titleFrance, titleHolland As String
+        Dim messageEnglish, messageHolland, messageFrance, messageGermany As String
+        Dim fullEnglish, fullGermany, fullFrance, fullHolland As Object
+        titleEnglish = "File " & exeName & ".mde is missing."
+        messageEnglish = "Please insert " & filename & " installation CD and reinstall."
+        fullEnglish = titleEnglish & vbNewLine & messageEnglish
         titleGermany = "Die Datei " & exeName & ".mde fehlt."
         messageGermany = "Bitte legen Sie die Installations-CD für " & exeName & " ein und installieren Sie erneut."
         fullGermany = titleGermany & vbNewLine & messageGermany
@@ -327,7 +324,7 @@ Public Class Form1
         messageHolland = "Plaats de installatie-cd van " & exeName & " in de speler en installeer opnieuw."
         fullHolland = titleHolland & vbNewLine & messageHolland
 
-        MsgBox(fullEenglish & vbNewLine & vbNewLine & fullGermany & vbNewLine & vbNewLine & _
+        MsgBox(fullEnglish & vbNewLine & vbNewLine & fullGermany & vbNewLine & vbNewLine & _
                fullFrance & vbNewLine & vbNewLine & fullHolland, MsgBoxStyle.Critical, _
                "Installation error / Installationsfehler / Erreur d'installation / Installatiefout")
 
@@ -339,8 +336,6 @@ Public Class Form1
     ''' digits; millisecond 7 becomes "0007". Two starts in the same millisecond get the same key.
     ''' </summary>
     Private Function CreateKeyForAccess() As String
-        Dim resultCreateKeyForAccess As String
-
         Dim sKey As String
         Dim startupPath As String
         Dim startDate As DateTime
@@ -359,39 +354,37 @@ Public Class Form1
         millisecond = Format(startDate.Millisecond, "0000")
         sKey = year & month & day & "" & hour & minute & second & "" & millisecond
 
-        ' sk2 is relative to HKEY_CURRENT_USER, but Registry.SetValue needs a name that starts
-        ' with the hive, which is why sk1 is prefixed there.
-        Registry.CurrentUser.CreateSubKey(sk2 & "\LocationFluke" & sKey).Close()
+        ' trustedLocationsKeyName is relative to HKEY_CURRENT_USER, but Registry.SetValue needs a
+        ' name that starts with the hive, which is why rootKeyName is prefixed there.
+        Registry.CurrentUser.CreateSubKey(trustedLocationsKeyName & "\LocationFluke" & sKey).Close()
         ' Access trusts the folder given in Path, which is the launcher's folder that holds the
         ' .mde.
-        Registry.SetValue(sk1 & "\" & sk2 & "\LocationFluke" & sKey, "Path", startupPath)
-        Registry.SetValue(sk1 & "\" & sk2 & "\LocationFluke" & sKey, "Description", "Path of Contoso DMS 1.7.mde")
+        Registry.SetValue(rootKeyName & "\" & trustedLocationsKeyName & "\LocationFluke" & sKey, "Path", startupPath)
+        Registry.SetValue(rootKeyName & "\" & trustedLocationsKeyName & "\LocationFluke" & sKey, "Description", "Path of Contoso DMS 1.7.mde")
 
-        resultCreateKeyForAccess = sKey
-
-        CreateKeyForAccess = resultCreateKeyForAccess
+        CreateKeyForAccess = sKey
     End Function
 
     Private Sub DeleteKeyForAccess()
         Dim i As Integer
         ' Opened read-only only to list names. The delete goes through Registry.CurrentUser, not
         ' this handle.
-        Dim obj As Microsoft.Win32.RegistryKey = Registry.CurrentUser.OpenSubKey(sk2, False)
-        Dim rgkVersionsList2 As RegistryKey
+        Dim trustedLocations As RegistryKey = Registry.CurrentUser.OpenSubKey(trustedLocationsKeyName, False)
+        Dim locationKey As RegistryKey
         ' The names are captured before the loop, so deleting a subkey does not shift the indexes
         ' being visited.
-        Dim nms() As String = obj.GetSubKeyNames
+        Dim locationKeyNames() As String = trustedLocations.GetSubKeyNames
         ' Remove key identifying the application folder as Trusted location for current application
-        For i = 0 To obj.SubKeyCount - 1
-            rgkVersionsList2 = Registry.CurrentUser.OpenSubKey(sk2 & "\" & nms(i), False)
+        For i = 0 To trustedLocations.SubKeyCount - 1
+            locationKey = Registry.CurrentUser.OpenSubKey(trustedLocationsKeyName & "\" & locationKeyNames(i), False)
             ' RegistryKey.ToString gives the full name including the hive, so only the key created
             ' by this run matches. Other trusted locations are left untouched.
-            If LCase(rgkVersionsList2.ToString) = LCase(sk1 & "\" & sk2 & "\LocationFluke" & ts) Then
-                Registry.CurrentUser.DeleteSubKey(sk2 & "\LocationFluke" & ts)
+            If LCase(locationKey.ToString) = LCase(rootKeyName & "\" & trustedLocationsKeyName & "\LocationFluke" & locationKeySuffix) Then
+                Registry.CurrentUser.DeleteSubKey(trustedLocationsKeyName & "\LocationFluke" & locationKeySuffix)
             End If
-            rgkVersionsList2.Close()
+            locationKey.Close()
         Next
-        obj.Close()
+        trustedLocations.Close()
     End Sub
 
     Private Function GetBitness() As String
