@@ -46,7 +46,7 @@ namespace Reporting
 		Button okButton;
 		CheckBox PrintOnPlainPaper;
         ComboBox comboSendTo;
-        private Button button1;
+        private Button goButton;
         private GroupBox groupBox2;
         private Label label2;
         private Label label1;
@@ -97,7 +97,7 @@ namespace Reporting
 			this.PrintOnPlainPaper = new System.Windows.Forms.CheckBox();
 			this.comboSendTo = new System.Windows.Forms.ComboBox();
 			this.comboSendPage = new System.Windows.Forms.ComboBox();
-			this.button1 = new System.Windows.Forms.Button();
+			this.goButton = new System.Windows.Forms.Button();
 			this.groupBox2 = new System.Windows.Forms.GroupBox();
 			this.label3 = new System.Windows.Forms.Label();
 			this.label2 = new System.Windows.Forms.Label();
@@ -162,7 +162,7 @@ namespace Reporting
 			this.okButton.TabIndex = 0;
 			this.okButton.Text = "Close";
 			this.okButton.UseVisualStyleBackColor = true;
-			this.okButton.Click += new System.EventHandler(this.button2_Click);
+			this.okButton.Click += new System.EventHandler(this.okButton_Click);
 			// 
 			// PrintOnPlainPaper
 			// 
@@ -199,15 +199,15 @@ namespace Reporting
 			this.comboSendPage.Size = new System.Drawing.Size(205, 21);
 			this.comboSendPage.TabIndex = 6;
 			// 
-			// button1
+			// goButton
 			// 
-			this.button1.Location = new System.Drawing.Point(448, 34);
-			this.button1.Name = "button1";
-			this.button1.Size = new System.Drawing.Size(75, 23);
-			this.button1.TabIndex = 7;
-			this.button1.Text = "Go";
-			this.button1.UseVisualStyleBackColor = true;
-			this.button1.Click += new System.EventHandler(this.button1_Click);
+			this.goButton.Location = new System.Drawing.Point(448, 34);
+			this.goButton.Name = "goButton";
+			this.goButton.Size = new System.Drawing.Size(75, 23);
+			this.goButton.TabIndex = 7;
+			this.goButton.Text = "Go";
+			this.goButton.UseVisualStyleBackColor = true;
+			this.goButton.Click += new System.EventHandler(this.goButton_Click);
 			// 
 			// groupBox2
 			// 
@@ -215,7 +215,7 @@ namespace Reporting
 			this.groupBox2.Controls.Add(this.label2);
 			this.groupBox2.Controls.Add(this.PrintOnPlainPaper);
 			this.groupBox2.Controls.Add(this.label1);
-			this.groupBox2.Controls.Add(this.button1);
+			this.groupBox2.Controls.Add(this.goButton);
 			this.groupBox2.Controls.Add(this.comboSendPage);
 			this.groupBox2.Controls.Add(this.comboSendTo);
 			this.groupBox2.Location = new System.Drawing.Point(12, 12);
@@ -697,7 +697,7 @@ namespace Reporting
 			return "CertNic";
 		}
 
-		private void button2_Click(object sender, EventArgs e)
+		private void okButton_Click(object sender, EventArgs e)
 		{
 			Close();
 		}
@@ -919,7 +919,7 @@ namespace Reporting
 			} 
 		}
 
-        private void button1_Click(object sender, EventArgs e)
+        private void goButton_Click(object sender, EventArgs e)
         {
             // The selected index is used as the part number: 0 is all pages and n is part n. Every
             // page list must keep its entries in that order.

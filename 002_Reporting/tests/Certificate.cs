@@ -97,7 +97,7 @@ namespace Reporting.Tests
 		{
 			Find<ComboBox>("comboSendPage").SelectedIndex = page;
 			Find<ComboBox>("comboSendTo").SelectedItem = to;
-			Find<Button>("button1").PerformClick();
+			Find<Button>("goButton").PerformClick();
 		}
 
 		// What "Go" sends to the printer, which is standard output.
