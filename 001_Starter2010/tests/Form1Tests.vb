@@ -63,7 +63,7 @@ Public Class Form1Tests
     End Function
 
     <Fact>
-    Public Sub S1_LaunchesAccessOnTheMdeInATrustedFolderAndRemovesTheKeyAfter()
+    Public Sub LaunchesAccessOnTheMdeInATrustedFolderAndRemovesTheKeyAfter()
         Register("14")
         File.WriteAllText(Path.Combine(app, "Starter2010.mde"), "")
 
@@ -75,7 +75,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub S2_OnlyANewerAccessAsksYesToExitNoToLaunchIt()
+    Public Sub OnlyANewerAccessAsksYesToExitNoToLaunchIt()
         Register("16")
         File.WriteAllText(Path.Combine(app, "Starter2010.mde"), "")
 
@@ -87,7 +87,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub S3_NoAccessShowsTheNotInstalledBoxAndLaunchesNothing()
+    Public Sub NoAccessShowsTheNotInstalledBoxAndLaunchesNothing()
         File.WriteAllText(Path.Combine(app, "Starter2010.mde"), "")
 
         Dim output = Start("Return", "not installed")
@@ -97,7 +97,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub S4_MissingMdeShowsTheMissingFileBoxAndMakesNoKey()
+    Public Sub MissingMdeShowsTheMissingFileBoxAndMakesNoKey()
         Register("14")
 
         Dim output = Start("Return", "Installation error")

@@ -23,7 +23,7 @@ namespace Reporting.Tests
 		}
 
 		[Fact]
-		public void R1_OpensACertificate_PrintsCountsJoinsAndListsItsParts()
+		public void OpensACertificate_PrintsCountsJoinsAndListsItsParts()
 		{
 			using (Certificate certificate = Dpn1(observations: 25))
 			{
@@ -121,7 +121,7 @@ namespace Reporting.Tests
 		}
 
 		[Fact]
-		public void R2_PreviewShowsTheChosenPartUntilItsCloseButton()
+		public void PreviewShowsTheChosenPartUntilItsCloseButton()
 		{
 			using (Certificate certificate = Dpn1(observations: 1))
 			{
@@ -137,14 +137,14 @@ namespace Reporting.Tests
 		}
 
 		[Fact]
-		public void R3_PrintSendsTheChosenPartToThePrinter()
+		public void PrintSendsTheChosenPartToThePrinter()
 		{
 			using (Certificate certificate = Dpn1(observations: 1))
 				Assert.Equal("Board 1\n\fBoard 2\n\f", certificate.Print(4));
 		}
 
 		[Fact]
-		public void R4_SaveAsWritesTheChosenPartToTheFileChosen()
+		public void SaveAsWritesTheChosenPartToTheFileChosen()
 		{
 			using (Certificate certificate = Dpn1(observations: 1))
 			{
@@ -161,7 +161,7 @@ namespace Reporting.Tests
 		}
 
 		[Fact]
-		public void R5_DesignOpensAPartsTemplateAndTheNextPreviewShowsTheEdit()
+		public void DesignOpensAPartsTemplateAndTheNextPreviewShowsTheEdit()
 		{
 			using (Certificate certificate = Dpn1(observations: 1, mode: "Design"))
 			{
@@ -191,7 +191,7 @@ namespace Reporting.Tests
 		}
 
 		[Fact]
-		public void R6_DemoModeDrawsTheWatermarkOnThePreviewPage()
+		public void DemoModeDrawsTheWatermarkOnThePreviewPage()
 		{
 			using (Certificate certificate = Dpn1(observations: 1, mode: "Demo"))
 			{
@@ -206,7 +206,7 @@ namespace Reporting.Tests
 		}
 
 		[Fact]
-		public void R7_CloseClosesTheViewer()
+		public void CloseClosesTheViewer()
 		{
 			using (Certificate certificate = Dpn1(observations: 1))
 			{
